@@ -32,7 +32,7 @@ Public Class HealthCntrsCollection
   ''' and the first match wins. Any other type throws.
   ''' </summary>
   Public Function IndexOf(ByVal value As [Object]) As Integer
-    If TypeOf value Is [Integer] Then
+    If TypeOf value Is Integer Then
       Return CInt(value)
     ElseIf TypeOf value Is [String] Then
       Dim i As Integer

@@ -99,7 +99,7 @@ Public Class VelrizaGrid
                     "SessID8171699C1DFF4d33827AF4A661CF5B97") = _
                         Convert.ToBase64String( _
                             hasher.ComputeHash( _
-                                Text.Encoding.Unicode.GetBytes( _
+                                System.Text.Encoding.Unicode.GetBytes( _
                                 HttpContext.Current.Session.SessionID)))
 
             End If
@@ -604,7 +604,7 @@ Public Class VelrizaGrid
             ' or "[Name]" when removeColumnPrefix is set.
             Dim rgx As New System.Text.RegularExpressions.Regex( _
                 "\w\.", _
-                Text.RegularExpressions.RegexOptions.Compiled)
+                System.Text.RegularExpressions.RegexOptions.Compiled)
             Dim simpleName As String = rgx.Replace(name, "")
             If removeColumnPrefix Then
                 Return "[" & simpleName.Replace("]", "]]") & "]"
@@ -700,7 +700,7 @@ Public Class VelrizaGrid
             ' expressions is the usual cause.
             If ex.Number = 209 AndAlso _
                     ex.Message.Substring(0, 21) = "Ambiguous column name" Then
-                Dim errMsg As New Text.StringBuilder(ex.Message)
+                Dim errMsg As New System.Text.StringBuilder(ex.Message)
                 errMsg.Append(" Your query was: """).Append(Cmd.CommandText).Append("""")
                 errMsg.Append(errMsgExpl)
                 Throw New ApplicationException(errMsg.ToString)
@@ -950,7 +950,7 @@ Public Class VelrizaGrid
     ''' paging is on.
     ''' </summary>
     Private Sub CheckFields()
-        Dim miss As New Text.StringBuilder
+        Dim miss As New System.Text.StringBuilder
         If connStr Is Nothing OrElse connStr = "" Then
             miss.Append("ConnectionString")
         End If

@@ -55,7 +55,7 @@ namespace DraneTec
 		{
 			VelrizaGrid1.ConnectionString = "Data Source=localhost;Initial Catalog=Northwind;user id=DbUser;password=DbPassword";
 			VelrizaGrid1.QueryString = "SELECT Photo,FirstName as [First Name],LastName as [Last Name],Address,City,Region,PostalCode as ZIP,Country FROM Employees";
-			VelrizaGrid1.FormatImageColumn("Photo", DisplayImageType.ImageFile, 78, 0);
+			VelrizaGrid1.FormatImageColumn("Photo", DisplayImageType.Native, 78, 0);
 			// Connection, query and photo format are set on every request, postbacks included;
 			// only sorting and filling are limited to the first load.
 			if (!IsPostBack)
