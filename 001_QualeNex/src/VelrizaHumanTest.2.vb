@@ -98,7 +98,11 @@ Friend NotInheritable Class HumanText
         ' The graphics object must be released before the bitmap is encoded.
         cG.Dispose()
 
-        WriteJpegToResponse(btmp)
+        If imgMimeType = VelrizaHumanTest.ImageMimeTypeCode.Png Then
+            WritePngToResponse(btmp)
+        Else
+            WriteJpegToResponse(btmp)
+        End If
 
     End Sub
 
