@@ -11,7 +11,8 @@ Imports System.Web.UI.WebControls
 <DefaultEvent("AllUrlsFailed"), _
    ToolboxData("<{0}:VelrizaSureButton runat=server></{0}:VelrizaSureButton>"), _
    DefaultProperty("ImageUrl"), _
-   Designer("QualeNex.VelrizaSureBtnDesigner,QualeNex")> _
+   Designer("QualeNex.VelrizaSureBtnDesigner,QualeNex"), _
+   LicenseProvider(GetType(VelrizaInternalLicenseProvider))> _
 Public Class VelrizaSureButton
     Inherits ImageButton
 

@@ -14,7 +14,8 @@ Imports System.Windows.Forms
 <DefaultEvent("AllUrlsFailed"), _
   DefaultProperty("Text"), _
     ToolboxData("<{0}:VelrizaSureLink runat=server></{0}:VelrizaSureLink>"), _
-      Designer("QualeNex.VelrizaSureLinkDesigner,QualeNex")> _
+      Designer("QualeNex.VelrizaSureLinkDesigner,QualeNex"), _
+        LicenseProvider(GetType(VelrizaInternalLicenseProvider))> _
 Public Class VelrizaSureLink
   Inherits System.Web.UI.WebControls.WebControl
   Implements INamingContainer
