@@ -87,6 +87,8 @@ Public Class VelrizaImageManager
                     .BinaryWrite(imgData.ImageBytes)
                     .Flush()
                 End If
+                ' Mono's End does not always stop the page, which would then append its markup.
+                .SuppressContent = True
                 Try
                     .End()
                 Catch
