@@ -380,8 +380,9 @@ Public Class VelrizaServerHealth
         'data row
         Dim rw As New TableRow
         ' newRowNbr is the row's index in tblMain and names its help popup. LayoutRow later
-        ' passes the same index as rwNbr.
-        newRowNbr = Me.tblMain.Rows.Add(rw)
+        ' passes the same index as rwNbr. Mono's Rows.Add returns the count, not the index.
+        Me.tblMain.Rows.Add(rw)
+        newRowNbr = Me.tblMain.Rows.GetRowIndex(rw)
 
         'first column
         tc = New TableCell

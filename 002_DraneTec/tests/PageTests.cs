@@ -109,6 +109,15 @@ namespace DraneTec.Tests
             Assert.True(value.Success, page);
             Assert.Matches(@"^\d+([.,]\d+)?%$", value.Groups[1].Value);
         }
+
+        [Fact]
+        public void EachCounterLinkOpensItsOwnHelp()
+        {
+            var page = new Browser().Get("VelrizaServerHealthDemo.aspx").Html;
+            var rows = Regex.Matches(page, @"\(&#39;(\w+)&#39;\);"" href=""#"">[^<]*</a><div [^>]*id=""(\w+)""");
+            Assert.NotEmpty(rows);
+            Assert.All(rows.Cast<Match>(), row => Assert.Equal(row.Groups[2].Value, row.Groups[1].Value));
+        }
     }
 
     public class VelrizaSureLinkDemo
