@@ -141,6 +141,17 @@ namespace DraneTec.Tests
         }
 
         [Fact]
+        public void SortIsKeptAcrossVisits()
+        {
+            var page = b.Get(Page).Html;
+            var grid = new Grid(page);
+            b.PostBack(Page, page, "__EVENTTARGET", Target(grid.Header[grid.Index("Order")]));
+            var order = new Grid(b.Get(Page).Html).Column("Order").Select(int.Parse).ToList();
+            Assert.Equal(order.OrderBy(id => id), order);
+            Assert.NotEqual(grid.Column("Order"), order.Select(id => id.ToString()));
+        }
+
+        [Fact]
         public void PhotoLinkGivesTheEmployeePicture()
         {
             var g = new Grid(b.Get(Page).Html);
