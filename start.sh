@@ -34,7 +34,8 @@ fastcgi-mono-server4 /applications=/:"$top/002_DraneTec/src" /socket=tcp:127.0.0
 echo $! > "$host/fastcgi.pid"
 wait_port 1433 "The SQL Server stand-in" "$host/sqlserver.log"
 wait_port 9000 fastcgi-mono-server4 "$host/fastcgi.log"
-nginx -p "$host/../" -c host/nginx.conf
+# Its workers run as the user who starts it, so that they may write host/tmp inside a private checkout.
+nginx -p "$host/../" -c host/nginx.conf -g "user $(id -un) $(id -gn);"
 # The first request compiles the site; it is made here so that the site answers at once afterwards.
 curl -s -o /dev/null --max-time 120 http://localhost/_default.aspx || true
 echo "The demo site is on http://localhost/ (stop it with: $0 stop)"
