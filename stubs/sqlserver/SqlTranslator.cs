@@ -56,16 +56,22 @@ static class SqlTranslator
         var statements = new List<string>();
         var sb = new StringBuilder();
         int lvl = 0;
+        bool blank = true;
         foreach (var tok in t.Append(";"))
         {
             if (tok == "(") lvl++;
             else if (tok == ")") lvl--;
             if (tok == ";" && lvl <= 0)
             {
-                if (Lex(sb.ToString()).Any(x => !IsBlank(x))) statements.Add(sb.ToString().Trim());
+                if (!blank) statements.Add(sb.ToString().Trim());
                 sb.Clear();
+                blank = true;
             }
-            else sb.Append(tok);
+            else
+            {
+                sb.Append(tok);
+                blank &= IsBlank(tok);
+            }
         }
         return statements;
     }
