@@ -160,6 +160,8 @@ Friend NotInheritable Class HumanText
             g2.DrawString(chr, stretchFnt, fntBrush, 5 / distort, 5 / distort)
             g.DrawImage(charBmp, padX + dx, padY + dy)
             g2.Dispose()
+            charBmp.Dispose()
+            stretchFnt.Dispose()
 
             ' The advance is in scaled units, so for a size up to 30 each character moves 2*size
             ' pixels. This matches the 2*size per character reserved in bWidth.
@@ -261,7 +263,9 @@ Friend NotInheritable Class HumanText
             w1 = CType(pxSize * (0.1 + rnd.NextDouble), Single)
             h1 = CType(pxSize * (0.1 + rnd.NextDouble), Single)
             clr = RandomColor(cl1, cl2, alpha, rnd)
-            gr.FillEllipse(New SolidBrush(clr), x, y, w1, h1)
+            Using noiseBrush As New SolidBrush(clr)
+                gr.FillEllipse(noiseBrush, x, y, w1, h1)
+            End Using
 
         Next
 
