@@ -21,6 +21,7 @@ Friend Class DgNoteDbConfigFrm
   Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
 
     GetNoteDbFields()
+    MyBase.OnLoad(e)
 
   End Sub
 
@@ -34,8 +35,11 @@ Friend Class DgNoteDbConfigFrm
     flName = opf.FileName()
 
     doc = New XmlDocument
-    doc.Load(fs)
-    fs.Close()
+    Try
+      doc.Load(fs)
+    Finally
+      fs.Close()
+    End Try
 
     lblFile.Text = "file: " & flName
 
@@ -194,9 +198,9 @@ Public NotInheritable Class VelrizaEncryption
     Dim ict As System.Security.Cryptography.ICryptoTransform = rij.CreateDecryptor(rK, rI)
     Dim cs As New System.Security.Cryptography.CryptoStream(mStr, ict, Security.Cryptography.CryptoStreamMode.Read)
 
-    Dim ret(encrypted.Length() - 1) As Byte
-
-    cs.Read(ret, 0, ret.Length)
+    Dim plain As New System.IO.MemoryStream
+    cs.CopyTo(plain)
+    Dim ret As Byte() = plain.ToArray()
 
     mStr.Close()
 

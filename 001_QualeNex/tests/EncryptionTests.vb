@@ -6,8 +6,7 @@ Public Class EncryptionTests
         Dim plain = System.Text.Encoding.UTF8.GetBytes("FileName=photo.jpg;ID=7")
         Dim cipher = New VelrizaEncryption().Encrypt(plain)
         Assert.NotEqual(plain, cipher.Take(plain.Length))
-        Dim back = New VelrizaEncryption().Decrypt(cipher)
-        Assert.Equal(plain, back.Take(plain.Length))
+        Assert.Equal(plain, New VelrizaEncryption().Decrypt(cipher))
     End Sub
 
 End Class
