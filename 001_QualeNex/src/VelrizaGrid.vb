@@ -475,6 +475,7 @@ Public Class VelrizaGrid
 #Region " Sort Order Support "
 
     ' Supports SortItems: Column name and boolean Desc flag
+    <Serializable()> _
     Private Class SortItem
         Public Column As String
         Public Desc As Boolean
@@ -489,7 +490,8 @@ Public Class VelrizaGrid
         End Sub
     End Class
 
-    ' QuerySortOrder class holds state info and produces SortString
+    ' QuerySortOrder class holds state info and produces SortString; view state serializes it
+    <Serializable()> _
     Private Class QuerySortOrder
 
         Private dontSortBy As New System.Collections.Specialized.StringCollection
@@ -599,11 +601,11 @@ Public Class VelrizaGrid
 
         Private Function ProcessColumnName(ByVal name As String, _
             ByVal removeColumnPrefix As Boolean) As String
-            ' Splits off a prefix of single word characters, each followed by a dot, and brackets
-            ' the rest. Any ']' is doubled so it stays one identifier. "t.Name" gives "t.[Name]",
-            ' or "[Name]" when removeColumnPrefix is set.
+            ' Splits off a prefix of words, each followed by a dot, and brackets the rest. Any ']'
+            ' is doubled so it stays one identifier. "Orders.Name" gives "Orders.[Name]", or
+            ' "[Name]" when removeColumnPrefix is set.
             Dim rgx As New System.Text.RegularExpressions.Regex( _
-                "\w\.", _
+                "\w+\.", _
                 System.Text.RegularExpressions.RegexOptions.Compiled)
             Dim simpleName As String = rgx.Replace(name, "")
             If removeColumnPrefix Then
@@ -612,7 +614,7 @@ Public Class VelrizaGrid
                 Dim prefix As String = name.Substring(0, name.Length - simpleName.Length)
                 ' When the removed characters do not form a leading prefix, the whole name is
                 ' bracketed unchanged.
-                If Not System.Text.RegularExpressions.Regex.IsMatch(prefix, "^(\w\.)*$") Then
+                If Not System.Text.RegularExpressions.Regex.IsMatch(prefix, "^(\w+\.)*$") Then
                     Return "[" & name.Replace("]", "]]") & "]"
                 End If
                 Return prefix _
@@ -742,7 +744,7 @@ Public Class VelrizaGrid
                 For indx = 0 To ds.Tables("Data").Columns.Count - 1
                     Dim dc As DataColumn = ds.Tables("Data").Columns(indx)
 
-                    If dc.DataType.FullName = "System.Byte[]" Then
+                    If dc.DataType.FullName = "System.Byte[]" AndAlso Not dr.IsNull(indx) Then
                         uprow(indx) = GetImageHTML(CType(dr(indx), Byte()), dc.ColumnName)
                     Else
                         uprow(indx) = dr(indx)
@@ -868,6 +870,7 @@ Public Class VelrizaGrid
                 imgStream.WriteTo(rsp.OutputStream)
         End Select
         imgStream.Close()
+        bmap.Dispose()
         ' End stops the request so the page markup is not appended to the image bytes.
         rsp.End()
     End Sub
@@ -896,6 +899,8 @@ Public Class VelrizaGrid
             If Not rdr Is Nothing AndAlso Not rdr.IsClosed Then
                 rdr.Close()
             End If
+            ' With no reader, nothing else closes the connection.
+            If rdr Is Nothing Then Conn.Close()
         End Try
     End Sub
 

@@ -16,7 +16,7 @@ namespace DraneTec.Tests
         static readonly StringComparer Ci = StringComparer.OrdinalIgnoreCase;   // like the NOCASE columns
 
         /// <summary>Employees in the order of their last names, each with its photo as the pages serve it
-        /// (the stored value less its 78-byte OLE header).</summary>
+        /// (the stored value less its 78-byte OLE header), or null where the photo is NULL.</summary>
         public static readonly List<(int Id, string Last, byte[] Photo)> Employees = Employ();
 
         static List<(int, string, byte[])> Employ()
@@ -24,9 +24,9 @@ namespace DraneTec.Tests
             var dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory);
             while (!File.Exists(Path.Combine(dir.FullName, "stubs/sqlserver/northwind.sql"))) dir = dir.Parent;
             return File.ReadLines(Path.Combine(dir.FullName, "stubs/sqlserver/northwind.sql"))
-                .Select(l => Regex.Match(l, @"^INSERT INTO Employees VALUES \((\d+), '[^']*', '([^']*)',.*X'([0-9A-F]+)'\);"))
+                .Select(l => Regex.Match(l, @"^INSERT INTO Employees VALUES \((\d+), '[^']*', '([^']*)',.*(?:X'([0-9A-F]+)'|NULL)\);"))
                 .Where(m => m.Success)
-                .Select(m => (int.Parse(m.Groups[1].Value), m.Groups[2].Value,
+                .Select(m => (int.Parse(m.Groups[1].Value), m.Groups[2].Value, !m.Groups[3].Success ? null :
                     Enumerable.Range(78, m.Groups[3].Length / 2 - 78).Select(i => Convert.ToByte(m.Groups[3].Value.Substring(2 * i, 2), 16)).ToArray()))
                 .OrderBy(e => e.Item2, Ci).ToList();
         }
@@ -102,6 +102,7 @@ namespace DraneTec.Tests
             Assert.Equal(Northwind.Employees.Select(e => e.Last), g.Column("Last Name"));
             foreach (var (row, employee) in g.Rows.Zip(Northwind.Employees, (r, e) => (r, e)))
             {
+                if (employee.Photo == null) { Assert.Equal("", Strip(row[g.Index("Photo")])); continue; }   // a NULL photo: an empty cell
                 var photo = b.Get(ImgSrc(row[g.Index("Photo")]));
                 Assert.Equal("image/bmp", photo.ContentType);
                 Assert.Equal(employee.Photo, photo.Body);
