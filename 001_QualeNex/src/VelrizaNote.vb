@@ -309,7 +309,7 @@ Public Class VelrizaNote
 
     <CategoryAttribute("Note"), _
     BrowsableAttribute(True), _
-    DescriptionAttribute("Header to be displayed above the text box. Can contain HTML tags."), _
+    DescriptionAttribute("Header to be displayed above the text box. Can contain HTML tags when set in the page's markup."), _
     BindableAttribute(False)> _
     Public Property PageHeader() As String
         Get
@@ -497,6 +497,8 @@ Public Class VelrizaNote
                     sb.Append("<TABLE cellSpacing=""1"" cellPadding=""1"" width=""100%"" height=""100%"" border=""0"">")
 
                     If Not pgHeader Is Nothing AndAlso pgHeader <> String.Empty Then
+                        ' Only the header that the page declares is written as HTML; any other header in the URL is encoded.
+                        If pgHeader <> CType(Me.ViewState("PageHeader"), String) Then pgHeader = System.Web.HttpContext.Current.Server.HtmlEncode(pgHeader)
                         sb.Append("<TR align=""center""><TD>").Append(pgHeader).Append("</TD></TR>")
                     End If
 
@@ -635,7 +637,7 @@ Public Class VelrizaNote
         myConnection.Open()
 
         Try
-            Return CType(myCommand.ExecuteScalar, String)
+            Return TryCast(myCommand.ExecuteScalar, String)
         Finally
             myConnection.Close()
         End Try
@@ -644,7 +646,7 @@ Public Class VelrizaNote
     Private Sub WriteNotesToDB(ByVal txtNotes As String, ByVal dp As NoteDatabaseParameters)
         Dim myConnection As New SqlClient.SqlConnection(dp.ConnectionString)
         Dim cmText As String = "SELECT " + dp.NotesColumn + " FROM " + dp.TableName + " WHERE " + dp.UserIdColumn + " = @UserID AND " + dp.PageIdColumn + " = @PageID"
-        Dim str As String
+        Dim str As Object
         Dim myCommand As New SqlClient.SqlCommand(cmText, myConnection)
         myCommand.CommandType = CommandType.Text
         myCommand.Parameters.Add("@UserID", SqlDbType.NVarChar).Value = dp.UserID
@@ -653,7 +655,8 @@ Public Class VelrizaNote
         myConnection.Open()
 
         Try
-            str = CType(myCommand.ExecuteScalar, String)
+            ' Nothing when there is no row; a row whose notes are NULL gives DBNull and is updated.
+            str = myCommand.ExecuteScalar
             If str Is Nothing Then
                 cmText = "INSERT INTO " + dp.TableName + "(" + dp.UserIdColumn + "," + dp.PageIdColumn + "," + dp.NotesColumn + ") VALUES(@UserID,@PageID,@Notes)"
             Else
@@ -669,6 +672,9 @@ Public Class VelrizaNote
     End Sub
 
     Protected Overrides Sub Render(ByVal writer As System.Web.UI.HtmlTextWriter)
+
+        ' Not rendered for a user who is not authenticated when the action says so; the designer still shows it.
+        If Not Me.DesignMode AndAlso NotAuthenticatedAction = NotAuthenticatedActionCode.DoNotRender AndAlso Not Me.Page.User.Identity.IsAuthenticated Then Exit Sub
 
         If Not System.Configuration.ConfigurationSettings.AppSettings(APP_NOTES_DISABLE) Is Nothing Then
             If System.Configuration.ConfigurationSettings.AppSettings(APP_NOTES_DISABLE).ToLower = "true" _

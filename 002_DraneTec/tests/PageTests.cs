@@ -51,18 +51,37 @@ namespace DraneTec.Tests
 
     public class VelrizaNoteDemo
     {
+        readonly Browser b = new Browser();
+
+        string Window()
+        {
+            var link = Attrs(Regex.Match(b.Get("VelrizaNoteDemo.aspx").Html, @"<a\b[^>]*id=""VelrizaNote1""[^>]*>").Value);
+            return Regex.Match(link["onclick"], @"window\.open\('([^']*)'").Groups[1].Value;
+        }
+
         [Fact]
         public void WindowStoresTheNotesAndShowsThemAgain()
         {
-            var b = new Browser();
-            var link = Attrs(Regex.Match(b.Get("VelrizaNoteDemo.aspx").Html, @"<a\b[^>]*id=""VelrizaNote1""[^>]*>").Value);
-            var window = Regex.Match(link["onclick"], @"window\.open\('([^']*)'").Groups[1].Value;
+            var window = Window();
             var form = b.Get(window).Html;
             var note = "Note " + Guid.NewGuid();
             var fields = Fields(form);
             fields["txtNotes"] = note;
             Assert.Equal(200, b.Send(Attrs(Regex.Match(form, @"<form\b[^>]*>", RegexOptions.IgnoreCase).Value)["action"], fields).Status);
             Assert.Equal(note, Fields(b.Get(window).Html)["txtNotes"]);
+        }
+
+        // The window's address carries its settings, the header 11th; the page declares "Notes on this page".
+        [Fact]
+        public void WindowShowsItsHeaderAndAHeaderFromElsewhereAsText()
+        {
+            var window = Window();
+            Assert.Contains("<TD>Notes on this page</TD>", b.Get(window).Html);
+            int at = window.IndexOf('=') + 1;
+            var settings = WebUtility.UrlDecode(window.Substring(at)).Split('=');
+            settings[10] = WebUtility.UrlEncode("Notes <i>and</i> more");
+            var other = b.Get(window.Substring(0, at) + WebUtility.UrlEncode(string.Join("=", settings))).Html;
+            Assert.Contains("<TD>Notes &lt;i&gt;and&lt;/i&gt; more</TD>", other);
         }
     }
 
