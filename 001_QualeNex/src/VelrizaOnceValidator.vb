@@ -254,7 +254,7 @@ Public Class VelrizaOnceValidator
 				  "var sbmtEC0F18A86E1942108255585EAD2804E9 = false;" & _
 		"function fn49DE0B8A29C24ae0A8737A0F41D9EC02(){" & _
 		"if(sbmtEC0F18A86E1942108255585EAD2804E9 == true)" & _
-		"{alert('" & HttpContext.Current.Server.HtmlEncode(ErrorMessage.Replace("'", "\'")) & "'); return false;}" & _
+		"{alert('" & HttpUtility.JavaScriptStringEncode(ErrorMessage) & "'); return false;}" & _
 		"else{sbmtEC0F18A86E1942108255585EAD2804E9 = true; return true;}" & _
 		"}" & _
 		  "</SCRIPT>"
@@ -274,9 +274,14 @@ Public Class VelrizaOnceValidator
 			HttpContext.Current.Session("3C86563B-5C8E-4a54-AF02-0170994130A3") = screenID
 			ViewState("3C86563B-5C8E-4a54-AF02-0170994130A3") = screenID
 		Else
-			' On failure no new token is stored, and the message is rebuilt. With the
+			' On failure no new token is stored, unless the session lost its token (it timed
+			' out): then the page rendered now can be posted. The message is rebuilt. With the
 			' defaults: "This page has been submited already! <a href="ContinueUrl.htm">Click
 			' here to continue</a>".
+			If HttpContext.Current.Session("3C86563B-5C8E-4a54-AF02-0170994130A3") Is Nothing Then
+				HttpContext.Current.Session("3C86563B-5C8E-4a54-AF02-0170994130A3") = screenID
+				ViewState("3C86563B-5C8E-4a54-AF02-0170994130A3") = screenID
+			End If
 			ErrorMessage = ""
 			If (contUrl IsNot Nothing) AndAlso (contUrl <> "") Then
 				ErrorMessage = "<a href=""" & contUrl & """>" & contTxt & "</a>"

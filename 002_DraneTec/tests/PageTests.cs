@@ -109,6 +109,16 @@ namespace DraneTec.Tests
             Assert.StartsWith("This page has been submited already!", Text(again.Html, "VelrizaOnceValidator1"));
         }
 
+        // This visitor's session holds no token, as when it has timed out.
+        [Fact]
+        public void PageOfALostSessionIsRefusedOnceThenGoesThrough()
+        {
+            var refused = b.PostBack(Page, new Browser().Get(Page).Html, "txtName", "Ann", "btnSubmit", "Submit");
+            Assert.Equal(200, refused.Status);
+            var sent = b.PostBack(Page, refused.Html, "txtName", "Ann", "btnSubmit", "Submit");
+            Assert.Equal(302, sent.Status);
+        }
+
         [Fact]
         public void EmptyNameIsStopped()
         {
