@@ -24,14 +24,15 @@ Public Event DoneSuccess(ByVal sender As DgAsyncRequest)
 
     Public Sub BeginDnsTest()
         done = False
-        rqUrl = UrlTransformer.ToAbsoluteHttp(rqUrl)
-        rqst = CType(WebRequest.Create(rqUrl), HttpWebRequest)
-        rqst.KeepAlive = False
-        ' HEAD asks for headers only, so the check does not download the page body.
-        rqst.Method = "HEAD"
-        rqst.UserAgent = "zzzzzzzzzzz"
-
+        ' An address that is not a valid URI fails here and is reported through DoneFailure too.
         Try
+            rqUrl = UrlTransformer.ToAbsoluteHttp(rqUrl)
+            rqst = CType(WebRequest.Create(rqUrl), HttpWebRequest)
+            rqst.KeepAlive = False
+            ' HEAD asks for headers only, so the check does not download the page body.
+            rqst.Method = "HEAD"
+            rqst.UserAgent = "zzzzzzzzzzz"
+
             Dim asResult As IAsyncResult
             asResult = rqst.BeginGetResponse(AddressOf RespCallback, Nothing)
             ' rqTimeout is in seconds and the wait takes milliseconds, so 10 gives 10000. The

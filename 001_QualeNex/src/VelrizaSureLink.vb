@@ -181,18 +181,22 @@ Public Class VelrizaSureLink
   End Property
   Public Property CausesValidation() As Boolean
     Get
+      Me.EnsureChildControls()
       Return lBtn.CausesValidation
     End Get
     Set(ByVal Value As Boolean)
+      Me.EnsureChildControls()
       lBtn.CausesValidation = Value
     End Set
   End Property
 
   Public Overrides Property CssClass() As String
     Get
+      Me.EnsureChildControls()
       Return lBtn.CssClass
     End Get
     Set(ByVal Value As String)
+      Me.EnsureChildControls()
       lBtn.CssClass = Value
     End Set
   End Property
