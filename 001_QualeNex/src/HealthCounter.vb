@@ -276,6 +276,7 @@ Public Class HealthCounter
       'create a header counter
       copy = New HealthCounter(Me.txt)
       copy.HeaderCssClass = Me.HeaderCssClass
+      copy.HeaderAllign = Me.HeaderAllign
     Else
       ' Minumum needed to define a graph series:
       ' Category, Counter, Instance, and Max, Yellow and Red values
@@ -377,17 +378,18 @@ Public Class HealthCounter
   End Function
 
   ''' <summary>
-  ''' Call this after firstSample. Any error left by firstSample makes the result 0.
+  ''' Call this after firstSample. Any error, left by firstSample or in the second sample, makes the result 0.
   ''' </summary>
   Public Sub getResult()
     If Me.isHdr Then Exit Sub
     If Me.errMsg Is Nothing Then
       Try
         Me.sample2 = Me.cntr.NextSample
+        Me.Result = CounterSample.Calculate(Me.sample1, Me.sample2)
       Catch ex As Exception
         Me.errMsg = ex.Message
+        Me.Result = 0
       End Try
-      Me.Result = CounterSample.Calculate(Me.sample1, Me.sample2)
 
     Else
       Me.Result = 0
@@ -402,6 +404,10 @@ Public Class HealthCounter
     Me.hlp = Nothing
     If Me.isHdr Then Exit Sub
     Try
+      If Me.cntr IsNot Nothing Then
+        Me.cntr.Dispose()
+        Me.cntr = Nothing
+      End If
       Me.cntr = New PerformanceCounter(Me.ctgName, _
                                        Me.cntrName, Me.instName, machineName)
       If Me.cntr Is Nothing Then

@@ -665,6 +665,7 @@ Public Class VelrizaServerHealth
     ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         RegisterPopupScripts()
+        MyBase.OnLoad(e)
     End Sub
 
 End Class

@@ -19,4 +19,16 @@ Public Class HealthCounterTests
         Assert.Equal("42 of 100, warn 50, alert 90", c.ResultString)
     End Sub
 
+    ' The second sample fails, as when the machine stops answering between the two samples.
+    <Fact>
+    Public Sub FailedSecondSampleGivesZeroAndItsError()
+        Dim c As New HealthCounter("Processor", "% Processor Time", "_Total", 100, 50, 90, "{0}")
+        c.firstSample(".")
+        Assert.Null(c.ErrorMessage)
+        GetType(HealthCounter).GetField("cntr", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(c, New PerformanceCounter())
+        c.getResult()
+        Assert.NotNull(c.ErrorMessage)
+        Assert.Equal(0, c.Result)
+    End Sub
+
 End Class
