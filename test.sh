@@ -6,7 +6,8 @@ top=$(cd "$(dirname "$0")" && pwd)
 xunit="mono ${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe"
 dotnet build "$top/001_QualeNex/tests" -nologo -v q
 dotnet build "$top/002_DraneTec/tests" -nologo -v q
-$xunit "$top/001_QualeNex/tests/bin/Debug/net48/QualeNex.Tests.dll"
+# The designers' dialogs among them need a display.
+xvfb-run -a $xunit "$top/001_QualeNex/tests/bin/Debug/net48/QualeNex.Tests.dll"
 trap '"$top/start.sh" stop' EXIT
 "$top/start.sh"
 $xunit "$top/002_DraneTec/tests/bin/Debug/net48/DraneTec.Tests.dll"

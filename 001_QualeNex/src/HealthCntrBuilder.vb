@@ -216,7 +216,13 @@ Public Class HealthCntrBuilder
     Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
         'get all counters for given machine      
         Cursor.Current = Cursors.WaitCursor
-        PopulateTree()
+        Try
+            PopulateTree()
+        Catch ex As Exception
+            ' The server cannot be read (unreachable or misspelled): the tree repaints again.
+            Me.trwCounters.EndUpdate()
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
         Cursor.Current = Cursors.Default
 
     End Sub
@@ -278,6 +284,7 @@ Public Class HealthCntrBuilder
                                      cntr.CounterName
         ElseIf TypeOf n.Tag Is String Then
             btnAdd.Enabled = True
+            pnlFormat.Enabled = True
 
             chGraph.Enabled = True
             If n.Nodes.Count > 0 Then
@@ -456,6 +463,14 @@ Public Class HealthCntrBuilder
                 Return
             End If
         End If
+        For Each t As TextBox In New TextBox() {txtYellow, txtRed}
+            If t.Text = String.Empty OrElse IsNumeric(t.Text) Then
+                ErrorProvider1.SetError(t, "")
+            Else
+                ErrorProvider1.SetError(t, "Value should be numeric")
+                Return
+            End If
+        Next
 
         Dim maxValue As Double
         If txtMax.Text = String.Empty Then

@@ -24,9 +24,8 @@ Friend Class HttpConnConfigFrm
 #End Region
 
   ''' <summary>
-  ''' Reads maxconnection from the first add element whose address is "*". If there is none, the
-  ''' up-down keeps its designer value of 40. A value outside 2 to 1000 is rejected by
-  ''' NumericUpDown.
+  ''' Reads maxconnection from the first add element whose address is "*". If there is none, or its
+  ''' value is not a whole number from 2 to 1000, the up-down keeps its designer value of 40.
   ''' </summary>
   Private Sub getCurrentNumber()
     Dim reader As Stream = New FileStream(Me.flName, FileMode.Open)
@@ -36,9 +35,12 @@ Friend Class HttpConnConfigFrm
     Me.doc = New XmlDocument
     ' Nothing referenced from outside the file is fetched while loading.
     Me.doc.XmlResolver = Nothing
-    Me.doc.Load(reader)
-    ' The stream is closed here so the file can be written again on save.
-    reader.Close()
+    Try
+      Me.doc.Load(reader)
+    Finally
+      ' The stream is closed here so the file can be written again on save.
+      reader.Close()
+    End Try
 
     lblFile.Text = "file: " + Me.flName
 
@@ -58,7 +60,10 @@ Friend Class HttpConnConfigFrm
     While i.MoveNext()
       If (i.Current.GetAttribute("address", "") = "*") Then
         flag = True
-        Me.nudNumber.Value = CInt(i.Current.GetAttribute("maxconnection", ""))
+        Dim n As Integer
+        If Integer.TryParse(i.Current.GetAttribute("maxconnection", ""), n) AndAlso n >= Me.nudNumber.Minimum AndAlso n <= Me.nudNumber.Maximum Then
+          Me.nudNumber.Value = n
+        End If
         Exit While
       End If
     End While
@@ -125,10 +130,10 @@ Friend Class HttpConnConfigFrm
   End Sub
 
   Protected Overrides Sub OnLoad(ByVal e As EventArgs)
-    ' opf.ShowDialog is never called, so this is always the preset name Web.config, taken relative
-    ' to the working directory.
+    ' The designer shows opf before this form, so this is the file the user chose.
     flName = Me.opf.FileName
     getCurrentNumber()
+    MyBase.OnLoad(e)
   End Sub
 
 End Class
