@@ -3,7 +3,7 @@
 # stand-in (stubs/sqlserver), fastcgi-mono-server4 and nginx. "./start.sh stop" ends all three.
 set -euo pipefail
 top=$(cd "$(dirname "$0")" && pwd)
-host=$top/002_DraneTec/host
+host=$top/DraneTec/host
 export MONO_IOMAP=all
 
 stop() {
@@ -26,11 +26,11 @@ if [ "${1:-}" = stop ]; then stop; exit 0; fi
 stop
 mkdir -p "$host/tmp"
 dotnet build "$top/stubs/sqlserver" -nologo -v q
-dotnet build "$top/002_DraneTec/src" -nologo -v q
+dotnet build "$top/DraneTec/src" -nologo -v q
 
 dotnet "$top/stubs/sqlserver/bin/Debug/net10.0/SqlServerStandIn.dll" > "$host/sqlserver.log" 2>&1 &
 echo $! > "$host/sqlserver.pid"
-fastcgi-mono-server4 /applications=/:"$top/002_DraneTec/src" /socket=tcp:127.0.0.1:9000 > "$host/fastcgi.log" 2>&1 &
+fastcgi-mono-server4 /applications=/:"$top/DraneTec/src" /socket=tcp:127.0.0.1:9000 > "$host/fastcgi.log" 2>&1 &
 echo $! > "$host/fastcgi.pid"
 wait_port 1433 "The SQL Server stand-in" "$host/sqlserver.log"
 wait_port 9000 fastcgi-mono-server4 "$host/fastcgi.log"

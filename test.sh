@@ -4,10 +4,10 @@
 set -euo pipefail
 top=$(cd "$(dirname "$0")" && pwd)
 xunit="mono ${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net452/xunit.console.exe"
-dotnet build "$top/001_QualeNex/tests" -nologo -v q
-dotnet build "$top/002_DraneTec/tests" -nologo -v q
+dotnet build "$top/QualeNex/tests" -nologo -v q
+dotnet build "$top/DraneTec/tests" -nologo -v q
 # The designers' dialogs among them need a display.
-xvfb-run -a $xunit "$top/001_QualeNex/tests/bin/Debug/net48/QualeNex.Tests.dll"
+xvfb-run -a $xunit "$top/QualeNex/tests/bin/Debug/net48/QualeNex.Tests.dll"
 trap '"$top/start.sh" stop' EXIT
 "$top/start.sh"
-$xunit "$top/002_DraneTec/tests/bin/Debug/net48/DraneTec.Tests.dll"
+$xunit "$top/DraneTec/tests/bin/Debug/net48/DraneTec.Tests.dll"
