@@ -2,19 +2,19 @@ Imports System.Threading
 Imports QualeNex.DgAsyncRequest
 
 Friend Class VelrizaLinksTest
-    Private WithEvents rq As DgAsyncRequest           ' to cover the entire class!!!
-    Dim urlFound As String = Nothing         ' to cover the entire class!!!
+    Private WithEvents rq As DgAsyncRequest
+    Dim urlFound As String = Nothing
     Dim allDone As New ManualResetEvent(False)
-    Dim AsRqsts() As DgAsyncRequest              ' to cover the entire class!!!
+    Dim AsRqsts() As DgAsyncRequest
 
     Friend Function SelectUrl(ByVal urls As VelrizaSLinksCollection, ByVal tmout As Integer) As String
 
         ' One request per link. With no links the array is empty and the wait runs its full time.
-        ReDim AsRqsts(urls.Count - 1)             ' to cover the entire class!!!
+        ReDim AsRqsts(urls.Count - 1)
 
         Dim i As Integer
-        For i = 0 To urls.Count - 1      ' to cover the entire class!!!
-            rq = New DgAsyncRequest                        ' to cover the entire class!!!
+        For i = 0 To urls.Count - 1
+            rq = New DgAsyncRequest
             rq.rqUrl = urls(i).NavigateUrl
             rq.rqTimeout = tmout
             AddHandler rq.DoneSuccess, AddressOf OnDoneSuccess
@@ -23,15 +23,13 @@ Friend Class VelrizaLinksTest
         Next i
 
         Dim d As DgAsyncRequest
-        For Each d In AsRqsts                ' to cover the entire class!!!
+        For Each d In AsRqsts
             d.BeginDnsTest()
         Next d
 
         ' Waits twice the per-request limit, e.g. tmout 5 gives 10000 ms. If no link succeeded,
         ' urlFound stays Nothing.
-        Dim bGotIt As Boolean = allDone.WaitOne(2 * tmout * 1000, True)
-        If Not bGotIt Then
-        End If
+        allDone.WaitOne(2 * tmout * 1000, True)
 
         Return urlFound
 
@@ -44,7 +42,7 @@ Friend Class VelrizaLinksTest
         urlFound = sender.rqUrl
 
         Dim d As DgAsyncRequest
-        For Each d In AsRqsts                ' to cover the entire class!!!
+        For Each d In AsRqsts
             d.Abort()
         Next d
 
@@ -57,7 +55,7 @@ Friend Class VelrizaLinksTest
     Public Sub OnDoneFailure(ByVal sender As DgAsyncRequest)
 
         Dim d As DgAsyncRequest
-        For Each d In AsRqsts                ' to cover the entire class!!!
+        For Each d In AsRqsts
             If Not d.done Then
                 Return
             End If
