@@ -56,10 +56,8 @@ Friend Class HttpConnConfigFrm
     ' look in the root first
     Dim i As XPathNodeIterator = _
        nav.Select("/configuration/system.net/connectionManagement/add")
-    Dim flag As Boolean = False
     While i.MoveNext()
       If (i.Current.GetAttribute("address", "") = "*") Then
-        flag = True
         Dim n As Integer
         If Integer.TryParse(i.Current.GetAttribute("maxconnection", ""), n) AndAlso n >= Me.nudNumber.Minimum AndAlso n <= Me.nudNumber.Maximum Then
           Me.nudNumber.Value = n

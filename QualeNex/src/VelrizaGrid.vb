@@ -179,8 +179,7 @@ Public Class VelrizaGrid
     Public Property KeepImagesInCacheSec() As Integer
         Get
             If ViewState("KeepImagesInCacheSec") Is Nothing Then
-                Dim dt As Integer = 300
-                Return dt
+                Return 300
             Else
                 Return CInt(ViewState("KeepImagesInCacheSec"))
             End If
@@ -714,7 +713,7 @@ Public Class VelrizaGrid
             Conn.Close()
         End Try
 
-        recFound = CInt(mRecCnt.ToString)
+        recFound = mRecCnt
         recDisplayed = ds.Tables("Data").Rows.Count
 
         Dim imgclmns As Boolean = False

@@ -19,9 +19,7 @@ Public Class VelrizaImageManager
 
     Const imgRequestFlag As String = "IB3A5370601B84bc582AFBF8405A499C2"
 
-    Dim isImgRq As Boolean
     Dim m_imgMgrSite As ISite = Nothing
-    Dim m_imgData As New VelrizaImageData
 
     Public Sub New()
         MyBase.new()
