@@ -354,20 +354,20 @@ Public Class VelrizaNote
         If Not Me.Page.User.Identity.IsAuthenticated AndAlso NotAuthenticatedAction <> NotAuthenticatedActionCode.AllowAccess AndAlso NotAuthenticatedAction <> NotAuthenticatedActionCode.ThrowException Then Exit Sub
 
         Dim str As New System.Text.StringBuilder
-        str = str.Append(System.Web.HttpContext.Current.Server.UrlEncode(Me.ID))
-        str = str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(frmTitle))
-        str = str.Append("="c).Append(tbColumns)
-        str = str.Append("="c).Append(tbRows)
-        str = str.Append("="c).Append(pgWidth)
-        str = str.Append("="c).Append(pgHeight)
-        str = str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(btnSbmText.ToString))
-        str = str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(btnCncText.ToString))
-        str = str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(btnSbmUrl))
-        str = str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(btnCncUrl))
-        str = str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(pgHeader))
-        str = str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(stSheetUrl))
-        str = str.Append("="c).Append(stCookie.ToString)
-        str = str.Append("="c).Append((Me.ID <> Me.UniqueID).ToString())
+        str.Append(System.Web.HttpContext.Current.Server.UrlEncode(Me.ID))
+        str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(frmTitle))
+        str.Append("="c).Append(tbColumns)
+        str.Append("="c).Append(tbRows)
+        str.Append("="c).Append(pgWidth)
+        str.Append("="c).Append(pgHeight)
+        str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(btnSbmText.ToString))
+        str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(btnCncText.ToString))
+        str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(btnSbmUrl))
+        str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(btnCncUrl))
+        str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(pgHeader))
+        str.Append("="c).Append(System.Web.HttpContext.Current.Server.UrlEncode(stSheetUrl))
+        str.Append("="c).Append(stCookie.ToString)
+        str.Append("="c).Append((Me.ID <> Me.UniqueID).ToString())
 
         Me.Attributes.Add("onclick", "window.open('" + thisPageUrl() + "?" + frmRqst + "=" + System.Web.HttpContext.Current.Server.UrlEncode(str.ToString) + "','" + Target + "','height=" + pgHeight.ToString + ",width=" + pgWidth.ToString + ",status=no,resizable=yes,toolbar=no,menubar=no,location=no');")
     End Sub
@@ -407,7 +407,7 @@ Public Class VelrizaNote
             End If
         End If
 
-        Dim bst As Boolean = False
+        Dim cancelled As Boolean = False
 
         Select Case rqstType
             Case RqstTypeCode.FormRequest
@@ -451,7 +451,7 @@ Public Class VelrizaNote
                     If ea.processed Or ea.Cancel Then
 
                         rtStr = ea.Notes
-                        bst = ea.Cancel
+                        cancelled = ea.Cancel
 
                     Else
 
@@ -462,9 +462,9 @@ Public Class VelrizaNote
                         dbp.Cancel = False
 
                         RaiseEvent SetDatabaseParameters(meID, dbp)
-                        bst = dbp.Cancel
+                        cancelled = dbp.Cancel
 
-                        If Not bst Then
+                        If Not cancelled Then
 
                             If dbp.ConnectionString Is Nothing OrElse dbp.ConnectionString = String.Empty Then
                                 dbp.ConnectionString = System.Configuration.ConfigurationSettings.AppSettings(APP_CONN_STR)
@@ -484,7 +484,7 @@ Public Class VelrizaNote
 
                 System.Web.HttpContext.Current.Response.Clear()
 
-                If Not bst Then
+                If Not cancelled Then
                     Dim sb As New System.Text.StringBuilder("<HTML><HEAD><TITLE>")
                     sb.Append(System.Web.HttpContext.Current.Server.HtmlEncode(frmTitle)).Append("</TITLE>")
                     If stSheetUrl <> String.Empty Then
