@@ -42,16 +42,16 @@ Public Class HealthCntrBuilder
         cmbSection.SelectedIndex = 0
 
         'decide what data to show for which section         
-        ShowSection(0) = prfMgr.ShowGeneralSection
-        ShowSection(1) = prfMgr.ShowWebSection
-        ShowSection(2) = prfMgr.ShowSqlSection
+        ShowSection(GroupId.General) = prfMgr.ShowGeneralSection
+        ShowSection(GroupId.WebServer) = prfMgr.ShowWebSection
+        ShowSection(GroupId.SqlServer) = prfMgr.ShowSqlSection
         ' The index is already 0, so the selection does not change, and the checkbox is set
         ' explicitly below.
         cmbSection.SelectedIndex = 0
 
         'set show data checkbox
 
-        chShowSection.Checked = ShowSection(0)
+        chShowSection.Checked = ShowSection(GroupId.General)
 
         'get custom lists
         Dim c As HealthCounter, d As HealthCounter, _
@@ -85,11 +85,11 @@ Public Class HealthCntrBuilder
 
         ' SelectedIndex must be 0 to 2. Any other value leaves hcc unset.
         Select Case cmbSection.SelectedIndex
-            Case 0
+            Case GroupId.General
                 hcc = genCol
-            Case 1
+            Case GroupId.WebServer
                 hcc = webCol
-            Case 2
+            Case GroupId.SqlServer
                 hcc = sqlCol
         End Select
 
@@ -562,11 +562,11 @@ Public Class HealthCntrBuilder
 
         'add counter to appropriate collection
         Select Case cmbSection.SelectedIndex
-            Case 0
+            Case GroupId.General
                 genCol.Add(hc)
-            Case 1
+            Case GroupId.WebServer
                 webCol.Add(hc)
-            Case 2
+            Case GroupId.SqlServer
                 sqlCol.Add(hc)
         End Select
 
@@ -701,11 +701,11 @@ Public Class HealthCntrBuilder
         Dim hcc As HealthCntrsCollection
 
         Select Case cmbSection.SelectedIndex
-            Case 0
+            Case GroupId.General
                 hcc = genCol
-            Case 1
+            Case GroupId.WebServer
                 hcc = webCol
-            Case 2
+            Case GroupId.SqlServer
                 hcc = sqlCol
         End Select
 
@@ -752,11 +752,11 @@ Public Class HealthCntrBuilder
         Dim hcc As HealthCntrsCollection
 
         Select Case cmbSection.SelectedIndex
-            Case 0
+            Case GroupId.General
                 hcc = genCol
-            Case 1
+            Case GroupId.WebServer
                 hcc = webCol
-            Case 2
+            Case GroupId.SqlServer
                 hcc = sqlCol
         End Select
 
@@ -800,11 +800,11 @@ Public Class HealthCntrBuilder
         ' Removal is by reference from the collection of the current section.
         For Each lvi In lvCounters.SelectedItems
             Select Case cmbSection.SelectedIndex
-                Case 0
+                Case GroupId.General
                     genCol.Remove(CType(lvi.Tag, HealthCounter))
-                Case 1
+                Case GroupId.WebServer
                     webCol.Remove(CType(lvi.Tag, HealthCounter))
-                Case 2
+                Case GroupId.SqlServer
                     sqlCol.Remove(CType(lvi.Tag, HealthCounter))
             End Select
         Next
@@ -840,11 +840,11 @@ Public Class HealthCntrBuilder
         hcc = ResetDefaultCollection(cmbSection.SelectedIndex, txtServer.Text())
 
         Select Case cmbSection.SelectedIndex
-            Case 0
+            Case GroupId.General
                 genCol = hcc
-            Case 1
+            Case GroupId.WebServer
                 webCol = hcc
-            Case 2
+            Case GroupId.SqlServer
                 sqlCol = hcc
         End Select
 
@@ -864,8 +864,7 @@ Public Class HealthCntrBuilder
         Dim hcc As New HealthCntrsCollection
 
         Select Case colID
-            'General
-            Case 0
+            Case GroupId.General
                 hcc.Add(New HealthCounter("General"))
                 hcc.Add(New HealthCounter("Processor", "% Processor Time", "_Total", 100, 50, 90, "{0:0.00}%"))
                 hcc.Add(New HealthCounter("Memory", "Available MBytes", "", 100, 64, 10, "{0:0.00} MBytes"))
@@ -874,8 +873,7 @@ Public Class HealthCntrBuilder
                 hcc.Add(New HealthCounter("PhysicalDisk", "% Disk Write Time", "", 100, 200, 200, "{0:0.0}%"))
                 hcc.Add(New HealthCounter("Network Interface", "Bytes Total/sec", "", "{0:0} Bytes/sec"))
 
-            'Web Server
-            Case 1
+            Case GroupId.WebServer
                 hcc.Add(New HealthCounter("ASP.NET"))
                 hcc.Add(New HealthCounter("ASP.NET Applications", "Requests/Sec", "__Total__", "{0:0.##}"))
                 hcc.Add(New HealthCounter("ASP.NET", "Requests Queued", "", "{0:0}"))
@@ -883,8 +881,7 @@ Public Class HealthCntrBuilder
                 hcc.Add(New HealthCounter("ASP.NET", "Application Restarts", "", "{0:0}"))
 
 
-            'Sql Server
-            Case 2
+            Case GroupId.SqlServer
                 hcc.Add(New HealthCounter("SQL Server"))
                 hcc.Add(New HealthCounter("SQLServer:Memory Manager", "Total Server Memory (KB)", "", "{0:0} KB"))
                 hcc.Add(New HealthCounter("SQLServer:Buffer Manager", "Buffer cache hit ratio", "", 100, 90, 70, "{0:0.0}%"))
@@ -937,9 +934,9 @@ Public Class HealthCntrBuilder
         prfMgr.GeneralCounters = genCol
         prfMgr.WebServerCounters = webCol
         prfMgr.SqlServerCounters = sqlCol
-        prfMgr.ShowGeneralSection = ShowSection(0)
-        prfMgr.ShowWebSection = ShowSection(1)
-        prfMgr.ShowSqlSection = ShowSection(2)
+        prfMgr.ShowGeneralSection = ShowSection(GroupId.General)
+        prfMgr.ShowWebSection = ShowSection(GroupId.WebServer)
+        prfMgr.ShowSqlSection = ShowSection(GroupId.SqlServer)
 
     End Sub
 
