@@ -25,13 +25,7 @@ namespace DraneTec
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				if (_txtCode != null)
-				{
-				}
 				_txtCode = value;
-				if (_txtCode != null)
-				{
-				}
 			}
 		}
 		
@@ -65,13 +59,7 @@ namespace DraneTec
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				if (_lblResult != null)
-				{
-				}
 				_lblResult = value;
-				if (_lblResult != null)
-				{
-				}
 			}
 		}
 		
@@ -84,13 +72,7 @@ namespace DraneTec
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				if (_VelrizaHumanTest1 != null)
-				{
-				}
 				_VelrizaHumanTest1 = value;
-				if (_VelrizaHumanTest1 != null)
-				{
-				}
 			}
 		}
 
@@ -132,8 +114,6 @@ namespace DraneTec
 				lblResult.Text = "Wrong answer. You are probably a machine..."; 
 			}
 		}
-
-private object designerPlaceholderDeclaration;
 
 		private System.Web.UI.WebControls.TextBox _txtCode;
 		private System.Web.UI.WebControls.Button _btnSubmit;

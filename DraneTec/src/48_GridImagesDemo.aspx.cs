@@ -25,13 +25,7 @@ namespace DraneTec
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				if (_VelrizaGrid1 != null)
-				{
-				}
 				_VelrizaGrid1 = value;
-				if (_VelrizaGrid1 != null)
-				{
-				}
 			}
 		}
 
@@ -66,8 +60,6 @@ namespace DraneTec
 				VelrizaGrid1.PopulateGrid();
 			}
 		}
-
-private object designerPlaceholderDeclaration;
 
 		private QualeNex.VelrizaGrid _VelrizaGrid1;
 	}

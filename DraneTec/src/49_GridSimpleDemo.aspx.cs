@@ -69,13 +69,7 @@ namespace DraneTec
 			[MethodImpl(MethodImplOptions.Synchronized)]
 			set
 			{
-				if (_VelrizaGrid1 != null)
-				{
-				}
 				_VelrizaGrid1 = value;
-				if (_VelrizaGrid1 != null)
-				{
-				}
 			}
 		}
 
@@ -110,8 +104,6 @@ namespace DraneTec
 				VelrizaGrid1.PopulateGrid();
 			}
 		}
-
-private object designerPlaceholderDeclaration;
 
 		private void lbtnExcelThisPage_Click(object sender, System.EventArgs e)
 		{
