@@ -54,8 +54,7 @@ Public Class VelrizaImageDesigner
             If .InitialDirectory Is Nothing OrElse .InitialDirectory = String.Empty Then
                 .InitialDirectory = "c:\inetpub\wwwroot\"
             End If
-            Dim chk As DialogResult = .ShowDialog
-            If chk = DialogResult.OK Then
+            If .ShowDialog = DialogResult.OK Then
                 dlgL.ShowDialog()
             End If
         End With

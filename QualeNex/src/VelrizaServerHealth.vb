@@ -524,7 +524,7 @@ Public Class VelrizaServerHealth
         If Me.ShowGeneralSection Then
             Dim i As Integer
             For i = 0 To genCntrs.Count - 1
-                Dim pc As HealthCounter = CType(genCntrs(i), HealthCounter)
+                Dim pc As HealthCounter = genCntrs(i)
                 Me.LayoutRow(rwNbr, pc)
                 rwNbr += 1
             Next
@@ -532,7 +532,7 @@ Public Class VelrizaServerHealth
         If Me.ShowWebSection Then
             Dim i As Integer
             For i = 0 To webCntrs.Count - 1
-                Dim pc As HealthCounter = CType(webCntrs(i), HealthCounter)
+                Dim pc As HealthCounter = webCntrs(i)
                 Me.LayoutRow(rwNbr, pc)
                 rwNbr += 1
             Next
@@ -540,7 +540,7 @@ Public Class VelrizaServerHealth
         If Me.ShowSqlSection Then
             Dim i As Integer
             For i = 0 To sqlCntrs.Count - 1
-                Dim pc As HealthCounter = CType(sqlCntrs(i), HealthCounter)
+                Dim pc As HealthCounter = sqlCntrs(i)
                 Me.LayoutRow(rwNbr, pc)
                 rwNbr += 1
             Next
