@@ -14,13 +14,13 @@ Public Class ImgMgrSite
     Private m_curComponent As IComponent
     Private m_curContainer As IContainer
     Private m_bDesignMode As Boolean
-    Private m_ImgURL As String
+    Private m_Name As String
 
     Public Sub New(ByVal actvCntr As IContainer, ByVal prntCmpnt As IComponent)
         m_curComponent = prntCmpnt
         m_curContainer = actvCntr
         m_bDesignMode = False
-        m_ImgURL = Nothing
+        m_Name = Nothing
     End Sub
 
 
@@ -50,11 +50,11 @@ Public Class ImgMgrSite
     ' Implements a read/write Name property (from ISite) on the class.
     Public Property Name() As String Implements ISite.Name
         Get
-            Return m_ImgURL
+            Return m_Name
         End Get
 
         Set(ByVal Value As String)
-            m_ImgURL = Value
+            m_Name = Value
         End Set
     End Property
 
